@@ -2,6 +2,7 @@ Imports System.ComponentModel
 Imports Cyrofen.Interop.PhotoPaintCore
 Imports System.Runtime.InteropServices
 
+<System.AddIn.AddIn("PrepAndStretch")>
 Public Class Addon
     Public Sub New(ByVal app As ICUIApplication)
         app.RegisterDataSource("PrepAndStretchDatasource", New AddonDatasourceFactory, Nothing, False)
