@@ -9,7 +9,6 @@ Partial Public Class DrawDialog
     'variables for scripts
 
 
-    Public Property DataSource As AddonDataSource
 
     ''' <summary>
     ''' Builds the border and grommets on a page, in one of three ways. A page whose marker layer is
