@@ -51,7 +51,7 @@ namespace Host
                 {
                     entryType = Assembly.LoadFrom(path).GetType(entryPoint);
                 }
-                catch (BadImageFormatException)
+                catch (Exception e) when (e is BadImageFormatException || e is FileNotFoundException)
                 {
                 }
                 ConstructorInfo constructor = entryType?.GetConstructor(new[] { typeof(ICUIApplication) });
