@@ -321,6 +321,17 @@ Partial Public Class DrawDialog
     End Function
 
     Public Function createNoneborder(ByVal unitAwareborderSize As Double) As Boolean
+        Return createStripBorder(unitAwareborderSize, Sub(fill) fill.ApplyNoFill())
+    End Function
+
+    ''' <summary>
+    ''' The solid colour border: the same four strips, filled with the colour picked for it.
+    ''' </summary>
+    Public Function createColorborder(ByVal unitAwareborderSize As Double) As Boolean
+        Return createStripBorder(unitAwareborderSize, Sub(fill) fill.ApplyUniformFill(myNewColor))
+    End Function
+
+    Private Function createStripBorder(ByVal unitAwareborderSize As Double, ByVal applyFill As Action(Of Cyrofen.Interop.VGCore.Fill)) As Boolean
 
         Dim layerAlreadyArtExist As Boolean = False
         ' The search runs from the top layer down and stops at the first layer with this title. A
@@ -347,55 +358,16 @@ Partial Public Class DrawDialog
         ' full width.
         Dim topRectangle As Cyrofen.Interop.VGCore.Shape = CyrofenDraw.ActiveLayer.CreateRectangle(0, CyrofenDraw.ActivePage.SizeHeight, CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight - unitAwareborderSize)
         topRectangle.Outline.SetNoOutline()
-        topRectangle.Fill.ApplyNoFill()
+        applyFill(topRectangle.Fill)
         Dim BottomRectangle As Cyrofen.Interop.VGCore.Shape = CyrofenDraw.ActiveLayer.CreateRectangle(0, 0, CyrofenDraw.ActivePage.SizeWidth, unitAwareborderSize)
         BottomRectangle.Outline.SetNoOutline()
-        BottomRectangle.Fill.ApplyNoFill()
+        applyFill(BottomRectangle.Fill)
         Dim LeftRectangle As Cyrofen.Interop.VGCore.Shape = CyrofenDraw.ActiveLayer.CreateRectangle(0, CyrofenDraw.ActivePage.SizeHeight, unitAwareborderSize, 0)
         LeftRectangle.Outline.SetNoOutline()
-        LeftRectangle.Fill.ApplyNoFill()
+        applyFill(LeftRectangle.Fill)
         Dim RightRectangle As Cyrofen.Interop.VGCore.Shape = CyrofenDraw.ActiveLayer.CreateRectangle(CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight, CyrofenDraw.ActivePage.SizeWidth - unitAwareborderSize, 0)
         RightRectangle.Outline.SetNoOutline()
-        RightRectangle.Fill.ApplyNoFill()
-
-        Return True
-    End Function
-
-    ''' <summary>
-    ''' Draws the same four strips as createNoneborder, filled with the colour picked for the
-    ''' solid colour border.
-    ''' </summary>
-    Public Function createColorborder(ByVal unitAwareborderSize As Double) As Boolean
-
-        Dim layerAlreadyArtExist As Boolean = False
-        For index As Integer = CyrofenDraw.ActivePage.Layers.Count To 1 Step -1
-            If CyrofenDraw.ActivePage.Layers(index).IsGuidesLayer Then
-                Continue For
-            End If
-            If CyrofenDraw.ActivePage.Layers(index).Name = Border_and_Grommet_title(3) Then
-                CyrofenDraw.ActivePage.Layers(index).Activate()
-                layerAlreadyArtExist = True
-                Exit For
-            End If
-        Next
-
-        If Not layerAlreadyArtExist Then
-            CyrofenDraw.ActivePage.CreateLayer(Border_and_Grommet_title(3)).Activate()
-        End If
-        resizePage(unitAwareborderSize)
-
-        Dim topRectangle As Cyrofen.Interop.VGCore.Shape = CyrofenDraw.ActiveLayer.CreateRectangle(0, CyrofenDraw.ActivePage.SizeHeight, CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight - unitAwareborderSize)
-        topRectangle.Outline.SetNoOutline()
-        topRectangle.Fill.ApplyUniformFill(myNewColor)
-        Dim BottomRectangle As Cyrofen.Interop.VGCore.Shape = CyrofenDraw.ActiveLayer.CreateRectangle(0, 0, CyrofenDraw.ActivePage.SizeWidth, unitAwareborderSize)
-        BottomRectangle.Outline.SetNoOutline()
-        BottomRectangle.Fill.ApplyUniformFill(myNewColor)
-        Dim LeftRectangle As Cyrofen.Interop.VGCore.Shape = CyrofenDraw.ActiveLayer.CreateRectangle(0, CyrofenDraw.ActivePage.SizeHeight, unitAwareborderSize, 0)
-        LeftRectangle.Outline.SetNoOutline()
-        LeftRectangle.Fill.ApplyUniformFill(myNewColor)
-        Dim RightRectangle As Cyrofen.Interop.VGCore.Shape = CyrofenDraw.ActiveLayer.CreateRectangle(CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight, CyrofenDraw.ActivePage.SizeWidth - unitAwareborderSize, 0)
-        RightRectangle.Outline.SetNoOutline()
-        RightRectangle.Fill.ApplyUniformFill(myNewColor)
+        applyFill(RightRectangle.Fill)
 
         Return True
     End Function
