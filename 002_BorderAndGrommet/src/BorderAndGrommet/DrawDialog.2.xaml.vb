@@ -315,29 +315,29 @@ Partial Public Class DrawDialog
             ' earlier run. The saved area then sits centred on it, offset by half the difference
             ' on each axis.
             If Me.CyrofenDraw.ActivePage.Layers(Border_and_Grommet_title(3)).Properties("stretchedPageSizeHeight", 1) = Me.CyrofenDraw.ActivePage.SizeHeight And Me.CyrofenDraw.ActivePage.Layers(Border_and_Grommet_title(3)).Properties("stretchedPageSizeWidth", 1) = Me.CyrofenDraw.ActivePage.SizeWidth Then
-                Me.actualPageSizeWidth = Me.CyrofenDraw.ConvertUnits(currentSavedPageSizeWidth, Cyrofen.Interop.VGCore.cdrUnit.cdrInch, Me.CyrofenDraw.ActiveDocument.Rulers.VUnits)
+                Me.actualPageSizeWidth = Me.CyrofenDraw.ConvertUnits(currentSavedPageSizeWidth, Cyrofen.Interop.VGCore.cdrUnit.cdrInch, Me.CyrofenDraw.ActiveDocument.Rulers.HUnits)
                 ' Saved sizes are native inches. A page stretched to 10 wide around a saved width
                 ' of 8 gives an offset of (10 - 8) / 2 = 1.
                 Me.startPreviewWidth = (Me.CyrofenDraw.ActivePage.SizeWidth - currentSavedPageSizeWidth) / 2.0#
                 Me.pageSizeWidthNative = currentSavedPageSizeWidth
-                Me.actualPageSizeHeight = Me.CyrofenDraw.ConvertUnits(currentSavedPageSizeHeight, Cyrofen.Interop.VGCore.cdrUnit.cdrInch, Me.CyrofenDraw.ActiveDocument.Rulers.HUnits)
+                Me.actualPageSizeHeight = Me.CyrofenDraw.ConvertUnits(currentSavedPageSizeHeight, Cyrofen.Interop.VGCore.cdrUnit.cdrInch, Me.CyrofenDraw.ActiveDocument.Rulers.VUnits)
                 Me.startPreviewHeight = (Me.CyrofenDraw.ActivePage.SizeHeight - currentSavedPageSizeHeight) / 2.0#
                 Me.pageSizeHeightNative = currentSavedPageSizeHeight
             Else
                 ' The page size changed since the save, so the whole current page is used with no
                 ' offset.
-                Me.actualPageSizeWidth = Me.CyrofenDraw.ConvertUnits(Me.CyrofenDraw.ActivePage.SizeWidth, Cyrofen.Interop.VGCore.cdrUnit.cdrInch, Me.CyrofenDraw.ActiveDocument.Rulers.VUnits)
+                Me.actualPageSizeWidth = Me.CyrofenDraw.ConvertUnits(Me.CyrofenDraw.ActivePage.SizeWidth, Cyrofen.Interop.VGCore.cdrUnit.cdrInch, Me.CyrofenDraw.ActiveDocument.Rulers.HUnits)
                 Me.startPreviewWidth = 0.0#
                 Me.pageSizeWidthNative = Me.CyrofenDraw.ActivePage.SizeWidth
-                Me.actualPageSizeHeight = Me.CyrofenDraw.ConvertUnits(Me.CyrofenDraw.ActivePage.SizeHeight, Cyrofen.Interop.VGCore.cdrUnit.cdrInch, Me.CyrofenDraw.ActiveDocument.Rulers.HUnits)
+                Me.actualPageSizeHeight = Me.CyrofenDraw.ConvertUnits(Me.CyrofenDraw.ActivePage.SizeHeight, Cyrofen.Interop.VGCore.cdrUnit.cdrInch, Me.CyrofenDraw.ActiveDocument.Rulers.VUnits)
                 Me.startPreviewHeight = 0.0#
                 Me.pageSizeHeightNative = Me.CyrofenDraw.ActivePage.SizeHeight
             End If
         Else
-            Me.actualPageSizeWidth = Me.CyrofenDraw.ConvertUnits(Me.CyrofenDraw.ActivePage.SizeWidth, Cyrofen.Interop.VGCore.cdrUnit.cdrInch, Me.CyrofenDraw.ActiveDocument.Rulers.VUnits)
+            Me.actualPageSizeWidth = Me.CyrofenDraw.ConvertUnits(Me.CyrofenDraw.ActivePage.SizeWidth, Cyrofen.Interop.VGCore.cdrUnit.cdrInch, Me.CyrofenDraw.ActiveDocument.Rulers.HUnits)
             Me.startPreviewWidth = 0.0#
             Me.pageSizeWidthNative = Me.CyrofenDraw.ActivePage.SizeWidth
-            Me.actualPageSizeHeight = Me.CyrofenDraw.ConvertUnits(Me.CyrofenDraw.ActivePage.SizeHeight, Cyrofen.Interop.VGCore.cdrUnit.cdrInch, Me.CyrofenDraw.ActiveDocument.Rulers.HUnits)
+            Me.actualPageSizeHeight = Me.CyrofenDraw.ConvertUnits(Me.CyrofenDraw.ActivePage.SizeHeight, Cyrofen.Interop.VGCore.cdrUnit.cdrInch, Me.CyrofenDraw.ActiveDocument.Rulers.VUnits)
             Me.startPreviewHeight = 0.0#
             Me.pageSizeHeightNative = Me.CyrofenDraw.ActivePage.SizeHeight
         End If

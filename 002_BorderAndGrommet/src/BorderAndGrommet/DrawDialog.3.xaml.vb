@@ -164,7 +164,11 @@ Partial Public Class DrawDialog
   ByVal e As RunWorkerCompletedEventArgs)
         If (e.Cancelled = True) Then
         ElseIf Not (e.Error Is Nothing) Then
-
+            ' A failed export still closes and undoes its command group, and the error is shown.
+            CyrofenDraw.Optimization = False
+            CyrofenDraw.ActiveDocument.EndCommandGroup()
+            CyrofenDraw.ActiveDocument.Undo(0)
+            MessageBox.Show(e.Error.Message)
         Else
             ' When both previews are requested, only the page preview is shown here. showpreview
             ' then starts the selection pass because runPagePreview is still True.
@@ -175,8 +179,8 @@ Partial Public Class DrawDialog
                 Me.Dispatcher.Invoke(Function() showpreview(True))
             Else
                 ' Reaching this branch means the selection pass has finished, so the selection
-                ' source is enabled and the request is cleared. Cancelled and failed runs change
-                ' nothing.
+                ' source is enabled and the request is cleared. Cancelled and failed runs leave
+                ' both as they are.
                 Me.Dispatcher.Invoke(Function() setSelectionReady())
                 runSelectionPreview = False
             End If
@@ -348,7 +352,8 @@ Partial Public Class DrawDialog
             OriginalDocumentUnits = CyrofenDraw.ActiveDocument.Unit
             OriginalDocumentRulerH = CyrofenDraw.ActiveDocument.Rulers.HUnits
             OriginalDocumentRulerV = CyrofenDraw.ActiveDocument.Rulers.VUnits
-            CyrofenDraw.ActiveDocument.Unit = cdrUnit.cdrMillimeter
+            ' The document unit stays inches, the unit that page and selection sizes are read in.
+            CyrofenDraw.ActiveDocument.Unit = cdrUnit.cdrInch
             CyrofenDraw.ActiveDocument.Rulers.HUnits = cdrUnit.cdrMillimeter
             CyrofenDraw.ActiveDocument.Rulers.VUnits = cdrUnit.cdrMillimeter
 
@@ -417,8 +422,6 @@ Partial Public Class DrawDialog
             effectLens.Freeze()
             effectLens = Nothing
             tempWhiteRectangle.Delete()
-            ' The frozen lens is hidden before the export.
-            tmpRect.Visible = False
             CyrofenDraw.ActiveDocument.ExportBitmap(tmpFilePath, cdrFilter.cdrPNG, _
                                   cdrExportRange.cdrSelection, cdrImageType.cdrRGBColorImage, 0, 0, 25, 25, cdrAntiAliasingType.cdrNoAntiAliasing, _
                                   False, False, False, False, cdrCompressionType.cdrCompressionJPEG).Finish()
@@ -558,7 +561,7 @@ Partial Public Class DrawDialog
         marginFromPage.IsEnabled = False
         ' An invalid margin is put back to the default and its style is reset. The flag then marks
         ' it valid, so turnOKOnOff no longer counts it against the dialog.
-        If (validateMinMarginValue() = False) Then
+        If Not IsNumeric(marginFromPage.Text) OrElse (validateMinMarginValue() = False) Then
             marginFromPage.Text = defaultMarginSize
             marginFromPage.BorderBrush = Brushes.DarkGray
             marginFromPage.Foreground = Brushes.Black

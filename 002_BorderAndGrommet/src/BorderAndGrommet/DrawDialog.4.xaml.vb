@@ -30,8 +30,10 @@ Partial Public Class DrawDialog
         ' If fields are not valid, then  abbort
 
         If grommetsPerSideRadio.IsChecked = True Then
-            ' The Text values are converted to numbers implicitly. The early return happens only
-            ' when both sides are under 2, so one side under 2 still goes through.
+            ' The Text values are converted to numbers implicitly, so a count that is no number
+            ' returns first. The next return happens only when both sides are under 2, so one
+            ' side under 2 still goes through.
+            If Not IsNumeric(numOfGrommetsVertical.Text) Or Not IsNumeric(numOfGrommetsHorizontal.Text) Then Return (False)
             If numOfGrommetsVertical.Text < 2 And numOfGrommetsHorizontal.Text < 2 Then Return (False)
 
             numGrommetsVertical = numOfGrommetsVertical.Text

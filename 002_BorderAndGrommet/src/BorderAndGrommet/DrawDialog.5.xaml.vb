@@ -17,7 +17,8 @@ Partial Public Class DrawDialog
                 textData.Text = textData.Text.Substring(0, 6)
             End If
             If Regex.Match(textData.Text, "\d").Success Then
-                textData.Text = Integer.Parse(Regex.Replace(textData.Text, "[^-?\d]", ""))
+                ' Digits and a leading minus are kept, so a negative count is parsed and marked red.
+                textData.Text = Integer.Parse(Regex.Replace(textData.Text, "(?!^-)\D", ""))
                 ' Rewriting Text moves the caret, so it is put back at the end and typing can go
                 ' on.
                 textData.Select(textData.Text.Length, 0)
@@ -231,8 +232,8 @@ Partial Public Class DrawDialog
                     grommetSize.BorderBrush = Brushes.Red
                     grommetSize.Foreground = Brushes.Red
                 End If
-                turnOKOnOff()
             End If
+            turnOKOnOff()
         End If
 
     End Sub

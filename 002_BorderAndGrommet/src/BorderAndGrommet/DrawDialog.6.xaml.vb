@@ -231,6 +231,7 @@ Partial Public Class DrawDialog
                 G_bArray.Last.CenterY = Margin
                 CyrofenDraw.ActiveSelection.AlignAndDistribute(cdrAlignDistributeH.cdrAlignDistributeHDistributeCenter, cdrAlignDistributeV.cdrAlignDistributeVNone, cdrAlignShapesTo.cdrAlignShapesToLastSelected, cdrDistributeArea.cdrDistributeToSelection, False, cdrTextAlignOrigin.cdrTextAlignBoundingBox)
             Else
+                CyrofenDraw.ActiveLayer.Shapes.Item(G_bottom.Name).CreateSelection()
                 Dim G_bottomRight As Shape = G_bottom.Duplicate(0, 0)
                 G_bottomRight.CenterX = CyrofenDraw.ActivePage.SizeWidth - Margin
                 G_bottomRight.CenterY = Margin
@@ -256,6 +257,7 @@ Partial Public Class DrawDialog
                 G_tArray.Last.CenterY = CyrofenDraw.ActivePage.SizeHeight - Margin
                 CyrofenDraw.ActiveSelection.AlignAndDistribute(cdrAlignDistributeH.cdrAlignDistributeHDistributeCenter, cdrAlignDistributeV.cdrAlignDistributeVNone, cdrAlignShapesTo.cdrAlignShapesToLastSelected, cdrDistributeArea.cdrDistributeToSelection, False, cdrTextAlignOrigin.cdrTextAlignBoundingBox)
             Else
+                CyrofenDraw.ActiveLayer.Shapes.Item(G_top.Name).CreateSelection()
                 Dim G_topRight As Shape = G_top.Duplicate(0, 0)
                 G_topRight.CenterX = CyrofenDraw.ActivePage.SizeWidth - Margin
                 G_topRight.CenterY = CyrofenDraw.ActivePage.SizeHeight - Margin
@@ -283,6 +285,7 @@ Partial Public Class DrawDialog
                 G_lArray.Last.CenterY = CyrofenDraw.ActivePage.SizeHeight - Margin
                 CyrofenDraw.ActiveSelection.AlignAndDistribute(cdrAlignDistributeH.cdrAlignDistributeHNone, cdrAlignDistributeV.cdrAlignDistributeVDistributeCenter, cdrAlignShapesTo.cdrAlignShapesToLastSelected, cdrDistributeArea.cdrDistributeToSelection, False, cdrTextAlignOrigin.cdrTextAlignBoundingBox)
             Else
+                CyrofenDraw.ActiveLayer.Shapes.Item(G_left.Name).CreateSelection()
                 Dim G_leftBottom As Shape = G_left.Duplicate(0, 0)
                 G_leftBottom.CenterX = Margin
                 G_leftBottom.CenterY = CyrofenDraw.ActivePage.SizeHeight - Margin
@@ -308,6 +311,7 @@ Partial Public Class DrawDialog
                 G_rArray.Last.CenterY = CyrofenDraw.ActivePage.SizeHeight - Margin
                 CyrofenDraw.ActiveSelection.AlignAndDistribute(cdrAlignDistributeH.cdrAlignDistributeHNone, cdrAlignDistributeV.cdrAlignDistributeVDistributeCenter, cdrAlignShapesTo.cdrAlignShapesToLastSelected, cdrDistributeArea.cdrDistributeToSelection, False, cdrTextAlignOrigin.cdrTextAlignBoundingBox)
             Else
+                CyrofenDraw.ActiveLayer.Shapes.Item(G_right.Name).CreateSelection()
                 Dim G_rightBottom As Shape = G_right.Duplicate(0, 0)
                 G_rightBottom.CenterX = CyrofenDraw.ActivePage.SizeWidth - Margin
                 G_rightBottom.CenterY = CyrofenDraw.ActivePage.SizeHeight - Margin

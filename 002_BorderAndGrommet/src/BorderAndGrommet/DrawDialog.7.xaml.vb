@@ -145,7 +145,7 @@ Partial Public Class DrawDialog
                 CyrofenDraw.ActiveDocument.Rulers.HUnits = cdrUnit.cdrInch
                 CyrofenDraw.ActiveDocument.Rulers.VUnits = cdrUnit.cdrInch
             Else
-                CyrofenDraw.ActiveDocument.Unit = cdrUnit.cdrMillimeter
+                CyrofenDraw.ActiveDocument.Unit = cdrUnit.cdrInch
                 CyrofenDraw.ActiveDocument.Rulers.HUnits = cdrUnit.cdrMillimeter
                 CyrofenDraw.ActiveDocument.Rulers.VUnits = cdrUnit.cdrMillimeter
             End If

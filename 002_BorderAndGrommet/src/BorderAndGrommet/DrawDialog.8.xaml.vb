@@ -19,8 +19,14 @@ Partial Public Class DrawDialog
         If (EnableBorder.IsChecked = True) Then
             If (EnableGrommets.IsChecked = True) Then
                 ' A border that is enabled must be larger than zero even when grommets are also
-                ' on.
-                If validateDecimalNumber(grommetSize, True) And CDbl(borderSize.Text) > 0 And validateDecimalNumber(marginFromPage, False) And PersideSpacingValid() And validateDecimalNumber(borderSize, False) Then
+                ' on, and a margin that marginFromPageValid rejects keeps OK off here too.
+                If validateDecimalNumber(grommetSize, True) And validateDecimalNumber(marginFromPage, False) And PersideSpacingValid() And validateDecimalNumber(borderSize, False) AndAlso CDbl(borderSize.Text) > 0 Then
+                    If marginFromPageValid = False Then
+                        DataSource.enableDisableOKBt(False)
+                        marginFromPage.BorderBrush = Brushes.Red
+                        marginFromPage.Foreground = Brushes.Red
+                        Return False
+                    End If
                     DataSource.enableDisableOKBt(True)
                     Return True
                 Else
@@ -29,7 +35,7 @@ Partial Public Class DrawDialog
                 End If
 
             Else
-                If validateDecimalNumber(borderSize, False) And CDbl(borderSize.Text) > 0 Then
+                If validateDecimalNumber(borderSize, False) AndAlso CDbl(borderSize.Text) > 0 Then
                     DataSource.enableDisableOKBt(True)
                     Return True
                 Else
@@ -227,8 +233,8 @@ Partial Public Class DrawDialog
         ' becomes 2.
         unroundedNumOfGrommets = CInt(pageSideRealSize / distanceNativeInInches)
 
-        ' A quotient below 1.5 rounds to 1 and also returns 0, even though one spacing fits.
-        If unroundedNumOfGrommets < 2 Then
+        ' A quotient below 1.5 rounds to 1: one spacing fits, so two grommets, one at each end.
+        If unroundedNumOfGrommets < 1 Then
             Return numOfGrommetsTotal
         End If
         ' The +1 adds the grommet at the starting end, so 4 intervals give 5 grommets. Math.Round

@@ -25,7 +25,7 @@ Public Class AddonDataSource
     End Sub
 
     Public Sub NotifyPropertyChanged(ByVal strProperty As String)
-        m_AppProxy.UpdateListeners("Enableborder")
+        m_AppProxy.UpdateListeners(strProperty)
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(strProperty))
     End Sub
 
