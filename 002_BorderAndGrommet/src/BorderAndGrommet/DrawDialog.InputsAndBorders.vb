@@ -334,7 +334,7 @@ Partial Public Class DrawDialog
 
     Private Function createStripBorder(ByVal unitAwareborderSize As Double, ByVal applyFill As Action(Of Cyrofen.Interop.VGCore.Fill)) As Boolean
 
-        Dim layerAlreadyArtExist As Boolean = False
+        Dim borderLayerExists As Boolean = False
         ' The search runs from the top layer down and stops at the first layer with this title. A
         ' second run reuses that layer instead of adding another one.
         For index As Integer = CyrofenDraw.ActivePage.Layers.Count To 1 Step -1
@@ -343,12 +343,12 @@ Partial Public Class DrawDialog
             End If
             If CyrofenDraw.ActivePage.Layers(index).Name = Border_and_Grommet_title(3) Then
                 CyrofenDraw.ActivePage.Layers(index).Activate()
-                layerAlreadyArtExist = True
+                borderLayerExists = True
                 Exit For
             End If
         Next
 
-        If Not layerAlreadyArtExist Then
+        If Not borderLayerExists Then
             CyrofenDraw.ActivePage.CreateLayer(Border_and_Grommet_title(3)).Activate()
         End If
         ' The page is resized first because the rectangles below read SizeHeight and SizeWidth
@@ -381,19 +381,19 @@ Partial Public Class DrawDialog
         ' times becomes 0.5 thick.
         Dim scaleChange As Double = unitAwareborderSize / smallestScale
 
-        Dim layerAlreadyArtExist As Boolean = False
+        Dim borderLayerExists As Boolean = False
         For index As Integer = CyrofenDraw.ActivePage.Layers.Count To 1 Step -1
             If CyrofenDraw.ActivePage.Layers(index).IsGuidesLayer Then
                 Continue For
             End If
             If CyrofenDraw.ActivePage.Layers(index).Name = Border_and_Grommet_title(3) Then
                 CyrofenDraw.ActivePage.Layers(index).Activate()
-                layerAlreadyArtExist = True
+                borderLayerExists = True
                 Exit For
             End If
         Next
 
-        If Not layerAlreadyArtExist Then
+        If Not borderLayerExists Then
             CyrofenDraw.ActivePage.CreateLayer(Border_and_Grommet_title(3)).Activate()
         End If
 

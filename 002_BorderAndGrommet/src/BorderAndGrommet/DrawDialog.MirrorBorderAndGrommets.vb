@@ -9,10 +9,7 @@ Partial Public Class DrawDialog
     'createborderMirror()
     '-----------------------------------------------------------------------
     Public Function createborderMirror(ByVal unitAwareborderSize As Double) As Boolean
-        ' The name is used as it stands: this flag turns True when the border layer named by
-        ' Border_and_Grommet_title.Item(3) already exists. In that case the existing layer is
-        ' reused and no second one is created.
-        Dim borderMirrorNotCreated As Boolean = False
+        Dim borderLayerExists As Boolean = False
         Dim layerCount As Integer = CyrofenDraw.ActivePage.Layers.Count
         Dim i As Integer
 
@@ -21,14 +18,14 @@ Partial Public Class DrawDialog
             If Not CyrofenDraw.ActivePage.Layers.Item(i).IsGuidesLayer Then
                 If CyrofenDraw.ActivePage.Layers.Item(i).Name = Border_and_Grommet_title.Item(3) Then
                     CyrofenDraw.ActivePage.Layers.Item(i).Activate()
-                    borderMirrorNotCreated = True
+                    borderLayerExists = True
                     Exit For
                 End If
             End If
         Next
 
         'create mirror border layer
-        If borderMirrorNotCreated = False Then
+        If borderLayerExists = False Then
             Dim borderLayer As Layer = CyrofenDraw.ActivePage.CreateLayer(Border_and_Grommet_title.Item(3)) 'set layer to border
             borderLayer.Activate()
         End If
@@ -135,20 +132,20 @@ Partial Public Class DrawDialog
     'createGrommet()
     '-----------------------------------------------------------------------
     Public Function createGrommet(ByVal G_size As Double) As Cyrofen.Interop.CyrofenDRAW.Shape
-        Dim grommetNotCreated As Boolean = False
+        Dim grommetLayerExists As Boolean = False
 
         For i = CyrofenDraw.ActivePage.Layers.Count To 1 Step -1
             If Not CyrofenDraw.ActivePage.Layers.item(i).IsGuidesLayer Then
                 If CyrofenDraw.ActivePage.Layers.item(i).Name = Border_and_Grommet_title.Item(1) Then
                     CyrofenDraw.ActivePage.Layers.item(i).Activate()
-                    grommetNotCreated = True
+                    grommetLayerExists = True
                     Exit For
                 End If
             End If
         Next
 
         'If grommet layer not present already, create new layer
-        If Not grommetNotCreated Then
+        If Not grommetLayerExists Then
             CyrofenDraw.ActivePage.CreateLayer(Border_and_Grommet_title.Item(1)).Activate()
         End If
 
