@@ -202,9 +202,7 @@ Partial Public Class DrawDialog
         Dim vCount As Integer = numGrommetsVertical
         ' Left and right rows use numGrommetsVertical, and top and bottom rows use
         ' numGrommetsHorizontal.
-        Dim polePos As Integer = numGrommetsVertical
         Dim hCount As Integer = numGrommetsHorizontal
-        Dim lineTarget As Integer = numGrommetsHorizontal
 
         If grommetsInBottomPressed Then
 
@@ -213,14 +211,14 @@ Partial Public Class DrawDialog
             G_bottom.CenterX = Margin
             G_bottom.CenterY = Margin
 
-            ' The array has lineTarget - 1 slots (0 to lineTarget - 2), which together with
-            ' G_bottom makes lineTarget grommets. For example, 5 gives G_bottom plus 4 duplicates.
+            ' The array has hCount - 1 slots (0 to hCount - 2), which together with
+            ' G_bottom makes hCount grommets. For example, 5 gives G_bottom plus 4 duplicates.
             ' The last is moved to the far end, and distributing centres spaces all of them evenly
             ' between the two ends.
-            If lineTarget > 2 Then
-                Dim G_bArray(lineTarget - 2) As Shape
+            If hCount > 2 Then
+                Dim G_bArray(hCount - 2) As Shape
                 CyrofenDraw.ActiveLayer.Shapes.Item(G_bottom.Name).CreateSelection()
-                For i = 0 To lineTarget - 2
+                For i = 0 To hCount - 2
                     G_bArray(i) = G_bottom.Duplicate(0, 0)
                     G_bArray(i).AddToSelection()
                 Next
@@ -283,10 +281,10 @@ Partial Public Class DrawDialog
                 CyrofenDraw.ActiveSelection.AlignAndDistribute(cdrAlignDistributeH.cdrAlignDistributeHNone, cdrAlignDistributeV.cdrAlignDistributeVDistributeCenter, cdrAlignShapesTo.cdrAlignShapesToLastSelected, cdrDistributeArea.cdrDistributeToSelection, False, cdrTextAlignOrigin.cdrTextAlignBoundingBox)
             Else
                 CyrofenDraw.ActiveLayer.Shapes.Item(G_left.Name).CreateSelection()
-                Dim G_leftBottom As Shape = G_left.Duplicate(0, 0)
-                G_leftBottom.CenterX = Margin
-                G_leftBottom.CenterY = CyrofenDraw.ActivePage.SizeHeight - Margin
-                G_leftBottom.AddToSelection()
+                Dim G_leftTop As Shape = G_left.Duplicate(0, 0)
+                G_leftTop.CenterX = Margin
+                G_leftTop.CenterY = CyrofenDraw.ActivePage.SizeHeight - Margin
+                G_leftTop.AddToSelection()
                 CyrofenDraw.ActiveSelection.AlignAndDistribute(cdrAlignDistributeH.cdrAlignDistributeHNone, cdrAlignDistributeV.cdrAlignDistributeVDistributeCenter, cdrAlignShapesTo.cdrAlignShapesToLastSelected, cdrDistributeArea.cdrDistributeToSelection, False, cdrTextAlignOrigin.cdrTextAlignBoundingBox)
             End If
         End If
@@ -297,10 +295,10 @@ Partial Public Class DrawDialog
             G_right.CenterX = CyrofenDraw.ActivePage.SizeWidth - Margin
             G_right.CenterY = Margin
 
-            If polePos > 2 Then
-                Dim G_rArray(polePos - 2) As Shape
+            If vCount > 2 Then
+                Dim G_rArray(vCount - 2) As Shape
                 CyrofenDraw.ActiveLayer.Shapes.Item(G_right.Name).CreateSelection()
-                For i = 0 To polePos - 2
+                For i = 0 To vCount - 2
                     G_rArray(i) = G_right.Duplicate(0, 0)
                     G_rArray(i).AddToSelection()
                 Next
@@ -309,37 +307,36 @@ Partial Public Class DrawDialog
                 CyrofenDraw.ActiveSelection.AlignAndDistribute(cdrAlignDistributeH.cdrAlignDistributeHNone, cdrAlignDistributeV.cdrAlignDistributeVDistributeCenter, cdrAlignShapesTo.cdrAlignShapesToLastSelected, cdrDistributeArea.cdrDistributeToSelection, False, cdrTextAlignOrigin.cdrTextAlignBoundingBox)
             Else
                 CyrofenDraw.ActiveLayer.Shapes.Item(G_right.Name).CreateSelection()
-                Dim G_rightBottom As Shape = G_right.Duplicate(0, 0)
-                G_rightBottom.CenterX = CyrofenDraw.ActivePage.SizeWidth - Margin
-                G_rightBottom.CenterY = CyrofenDraw.ActivePage.SizeHeight - Margin
-                G_rightBottom.AddToSelection()
+                Dim G_rightTop As Shape = G_right.Duplicate(0, 0)
+                G_rightTop.CenterX = CyrofenDraw.ActivePage.SizeWidth - Margin
+                G_rightTop.CenterY = CyrofenDraw.ActivePage.SizeHeight - Margin
+                G_rightTop.AddToSelection()
                 CyrofenDraw.ActiveSelection.AlignAndDistribute(cdrAlignDistributeH.cdrAlignDistributeHNone, cdrAlignDistributeV.cdrAlignDistributeVDistributeCenter, cdrAlignShapesTo.cdrAlignShapesToLastSelected, cdrDistributeArea.cdrDistributeToSelection, False, cdrTextAlignOrigin.cdrTextAlignBoundingBox)
             End If
         End If
 
-        ' The four duplicates sit at the margin-inset corners regardless of their variable names,
-        ' and all four share the name "corner".
+        ' The four duplicates sit at the margin-inset corners, and all four share the name "corner".
         If grommetsInCornersPressed Then
-
-            Dim G_bottomLeft As Shape = Grommet.Duplicate(0, 0)
-            G_bottomLeft.Name = "corner"
-            G_bottomLeft.CenterX = Margin
-            G_bottomLeft.CenterY = CyrofenDraw.ActivePage.SizeHeight - Margin
 
             Dim G_topLeft As Shape = Grommet.Duplicate(0, 0)
             G_topLeft.Name = "corner"
             G_topLeft.CenterX = Margin
-            G_topLeft.CenterY = Margin
+            G_topLeft.CenterY = CyrofenDraw.ActivePage.SizeHeight - Margin
 
-            Dim G_bottomRight As Shape = Grommet.Duplicate(0, 0)
-            G_bottomRight.Name = "corner"
-            G_bottomRight.CenterX = CyrofenDraw.ActivePage.SizeWidth - Margin
-            G_bottomRight.CenterY = CyrofenDraw.ActivePage.SizeHeight - Margin
+            Dim G_bottomLeft As Shape = Grommet.Duplicate(0, 0)
+            G_bottomLeft.Name = "corner"
+            G_bottomLeft.CenterX = Margin
+            G_bottomLeft.CenterY = Margin
 
             Dim G_topRight As Shape = Grommet.Duplicate(0, 0)
             G_topRight.Name = "corner"
             G_topRight.CenterX = CyrofenDraw.ActivePage.SizeWidth - Margin
-            G_topRight.CenterY = Margin
+            G_topRight.CenterY = CyrofenDraw.ActivePage.SizeHeight - Margin
+
+            Dim G_bottomRight As Shape = Grommet.Duplicate(0, 0)
+            G_bottomRight.Name = "corner"
+            G_bottomRight.CenterX = CyrofenDraw.ActivePage.SizeWidth - Margin
+            G_bottomRight.CenterY = Margin
 
         End If
 
