@@ -441,17 +441,14 @@ Partial Public Class DrawDialog
         CyrofenDraw.ActiveSelection.Group()
         CyrofenDraw.ActiveSelection.Copy()
 
-        Dim newActiveLayerShape As Cyrofen.Interop.VGCore.ShapeRange
-        newActiveLayerShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, CyrofenDraw.ActivePage.SizeHeight - smallestScale, CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight)
+        Dim newActiveLayerTopShape As Cyrofen.Interop.VGCore.ShapeRange
+        newActiveLayerTopShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, CyrofenDraw.ActivePage.SizeHeight - smallestScale, CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight)
         ' Paste makes the new copy the active selection, so each following crop cuts a fresh,
         ' uncropped copy of the group. The last crop has no paste after it, so no spare uncropped
         ' copy is left on the layer.
         CyrofenDraw.ActiveLayer.Paste()
-        Dim newActiveLayerTopShape As Cyrofen.Interop.VGCore.ShapeRange
-        ' This crop takes y from 0 to smallestScale, which is the bottom edge of the page, as the
-        ' strip rectangles in createNoneborder show. It is anchored at cdrTopMiddle below and
-        ' grows downward.
-        newActiveLayerTopShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, 0, CyrofenDraw.ActivePage.SizeWidth, smallestScale)
+        Dim newActiveLayerBottomShape As Cyrofen.Interop.VGCore.ShapeRange
+        newActiveLayerBottomShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, 0, CyrofenDraw.ActivePage.SizeWidth, smallestScale)
         CyrofenDraw.ActiveLayer.Paste()
         Dim newActiveLayerLeftShape As Cyrofen.Interop.VGCore.ShapeRange
         newActiveLayerLeftShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, 0, smallestScale, CyrofenDraw.ActivePage.SizeHeight)
@@ -459,67 +456,67 @@ Partial Public Class DrawDialog
         Dim newActiveLayerRightShape As Cyrofen.Interop.VGCore.ShapeRange
         newActiveLayerRightShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", CyrofenDraw.ActivePage.SizeWidth - smallestScale, 0, CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight)
         CyrofenDraw.ActiveLayer.Paste()
-        Dim newActiveLayerBottomLeftCornerShape As Cyrofen.Interop.VGCore.ShapeRange
-        newActiveLayerBottomLeftCornerShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, CyrofenDraw.ActivePage.SizeHeight - smallestScale, smallestScale, CyrofenDraw.ActivePage.SizeHeight)
-        CyrofenDraw.ActiveLayer.Paste()
-        Dim newActiveLayerBottomRightCornerShape As Cyrofen.Interop.VGCore.ShapeRange
-        newActiveLayerBottomRightCornerShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", CyrofenDraw.ActivePage.SizeWidth - smallestScale, CyrofenDraw.ActivePage.SizeHeight - smallestScale, CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight)
-        CyrofenDraw.ActiveLayer.Paste()
         Dim newActiveLayerTopLeftCornerShape As Cyrofen.Interop.VGCore.ShapeRange
-        newActiveLayerTopLeftCornerShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, 0, smallestScale, smallestScale)
+        newActiveLayerTopLeftCornerShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, CyrofenDraw.ActivePage.SizeHeight - smallestScale, smallestScale, CyrofenDraw.ActivePage.SizeHeight)
         CyrofenDraw.ActiveLayer.Paste()
         Dim newActiveLayerTopRightCornerShape As Cyrofen.Interop.VGCore.ShapeRange
-        newActiveLayerTopRightCornerShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", CyrofenDraw.ActivePage.SizeWidth - smallestScale, 0, CyrofenDraw.ActivePage.SizeWidth, smallestScale)
+        newActiveLayerTopRightCornerShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", CyrofenDraw.ActivePage.SizeWidth - smallestScale, CyrofenDraw.ActivePage.SizeHeight - smallestScale, CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight)
+        CyrofenDraw.ActiveLayer.Paste()
+        Dim newActiveLayerBottomLeftCornerShape As Cyrofen.Interop.VGCore.ShapeRange
+        newActiveLayerBottomLeftCornerShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, 0, smallestScale, smallestScale)
+        CyrofenDraw.ActiveLayer.Paste()
+        Dim newActiveLayerBottomRightCornerShape As Cyrofen.Interop.VGCore.ShapeRange
+        newActiveLayerBottomRightCornerShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", CyrofenDraw.ActivePage.SizeWidth - smallestScale, 0, CyrofenDraw.ActivePage.SizeWidth, smallestScale)
 
         ' The page is resized only after every crop has used the old page size.
         resizePage(unitAwareborderSize)
 
         ' ReferencePoint is a document-wide setting, so it is set again before every Stretch. Each
         ' strip is anchored on the side that faces the page, so it grows outward.
-        CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrBottomMiddle ' cdrBottomMiddle
-        newActiveLayerShape.Stretch(1, scaleChange, False)
+        CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrBottomMiddle
+        newActiveLayerTopShape.Stretch(1, scaleChange, False)
         ' After the stretch, this move shifts the strip by one sliver thickness so it sits beside
         ' the original page edge instead of over it.
-        newActiveLayerShape.Move(0, smallestScale)
+        newActiveLayerTopShape.Move(0, smallestScale)
         ' Flipping mirrors the stretched strip, so the side that touches the page shows the same
         ' artwork as the edge it was cut from.
-        newActiveLayerShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipVertical)
-
-        CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrTopMiddle
-        newActiveLayerTopShape.Stretch(1, scaleChange, False)
-        newActiveLayerTopShape.Move(0, -smallestScale)
         newActiveLayerTopShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipVertical)
 
+        CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrTopMiddle
+        newActiveLayerBottomShape.Stretch(1, scaleChange, False)
+        newActiveLayerBottomShape.Move(0, -smallestScale)
+        newActiveLayerBottomShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipVertical)
 
-        CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrMiddleRight ' cdrMiddleRight
+
+        CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrMiddleRight
         newActiveLayerLeftShape.Stretch(scaleChange, 1, False)
         newActiveLayerLeftShape.Move(-smallestScale, 0)
         newActiveLayerLeftShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipHorizontal)
 
-        CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrMiddleLeft ' cdrMiddleLeft
+        CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrMiddleLeft
         newActiveLayerRightShape.Stretch(scaleChange, 1, False)
         newActiveLayerRightShape.Move(smallestScale, 0)
         newActiveLayerRightShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipHorizontal)
 
         CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrBottomRight
-        newActiveLayerBottomLeftCornerShape.Stretch(scaleChange, 0, False)
-        newActiveLayerBottomLeftCornerShape.Move(-smallestScale, smallestScale)
-        newActiveLayerBottomLeftCornerShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipBoth)
-
-        CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrBottomLeft
-        newActiveLayerBottomRightCornerShape.Stretch(scaleChange, 0, False)
-        newActiveLayerBottomRightCornerShape.Move(smallestScale, smallestScale)
-        newActiveLayerBottomRightCornerShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipBoth)
-
-        CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrTopRight
         newActiveLayerTopLeftCornerShape.Stretch(scaleChange, 0, False)
-        newActiveLayerTopLeftCornerShape.Move(-smallestScale, -smallestScale)
+        newActiveLayerTopLeftCornerShape.Move(-smallestScale, smallestScale)
         newActiveLayerTopLeftCornerShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipBoth)
 
-        CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrTopLeft
+        CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrBottomLeft
         newActiveLayerTopRightCornerShape.Stretch(scaleChange, 0, False)
-        newActiveLayerTopRightCornerShape.Move(smallestScale, -smallestScale)
+        newActiveLayerTopRightCornerShape.Move(smallestScale, smallestScale)
         newActiveLayerTopRightCornerShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipBoth)
+
+        CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrTopRight
+        newActiveLayerBottomLeftCornerShape.Stretch(scaleChange, 0, False)
+        newActiveLayerBottomLeftCornerShape.Move(-smallestScale, -smallestScale)
+        newActiveLayerBottomLeftCornerShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipBoth)
+
+        CyrofenDraw.ActiveDocument.ReferencePoint = Cyrofen.Interop.VGCore.cdrReferencePoint.cdrTopLeft
+        newActiveLayerBottomRightCornerShape.Stretch(scaleChange, 0, False)
+        newActiveLayerBottomRightCornerShape.Move(smallestScale, -smallestScale)
+        newActiveLayerBottomRightCornerShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipBoth)
 
         Return True
 
