@@ -67,48 +67,48 @@ Partial Public Class DrawDialog
         CyrofenDraw.ActiveSelection.Copy()
 
 
-        Dim croppedBorderShape, croppedBorderShape2, croppedBorderShape3, _
-            croppedBorderShape4, croppedBorderShape5, croppedBorderShape6, _
-            croppedBorderShape7, croppedBorderShape8 As ShapeRange
+        Dim croppedTopShape, croppedBottomShape, croppedLeftShape, _
+            croppedRightShape, croppedTopLeftShape, croppedTopRightShape, _
+            croppedBottomLeftShape, croppedBottomRightShape As ShapeRange
 
 
         'crop border piece and paste in layer
-        croppedBorderShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, CyrofenDraw.ActivePage.SizeHeight - unitAwareborderSize, CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight) 'top
+        croppedTopShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, CyrofenDraw.ActivePage.SizeHeight - unitAwareborderSize, CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight)
         CyrofenDraw.ActiveLayer.Paste()
-        croppedBorderShape2 = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, 0, CyrofenDraw.ActivePage.SizeWidth, unitAwareborderSize) 'bottom
+        croppedBottomShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, 0, CyrofenDraw.ActivePage.SizeWidth, unitAwareborderSize)
         CyrofenDraw.ActiveLayer.Paste()
-        croppedBorderShape3 = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, 0, unitAwareborderSize, CyrofenDraw.ActivePage.SizeHeight) 'left
+        croppedLeftShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, 0, unitAwareborderSize, CyrofenDraw.ActivePage.SizeHeight)
         CyrofenDraw.ActiveLayer.Paste()
-        croppedBorderShape4 = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", CyrofenDraw.ActivePage.SizeWidth - unitAwareborderSize, 0, CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight) 'right
+        croppedRightShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", CyrofenDraw.ActivePage.SizeWidth - unitAwareborderSize, 0, CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight)
         CyrofenDraw.ActiveLayer.Paste()
-        croppedBorderShape5 = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, CyrofenDraw.ActivePage.SizeHeight - unitAwareborderSize, unitAwareborderSize, CyrofenDraw.ActivePage.SizeHeight) 'upper left
+        croppedTopLeftShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, CyrofenDraw.ActivePage.SizeHeight - unitAwareborderSize, unitAwareborderSize, CyrofenDraw.ActivePage.SizeHeight)
         CyrofenDraw.ActiveLayer.Paste()
-        croppedBorderShape6 = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", CyrofenDraw.ActivePage.SizeWidth - unitAwareborderSize, CyrofenDraw.ActivePage.SizeHeight - unitAwareborderSize, CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight) ' upper right
+        croppedTopRightShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", CyrofenDraw.ActivePage.SizeWidth - unitAwareborderSize, CyrofenDraw.ActivePage.SizeHeight - unitAwareborderSize, CyrofenDraw.ActivePage.SizeWidth, CyrofenDraw.ActivePage.SizeHeight)
         CyrofenDraw.ActiveLayer.Paste()
-        croppedBorderShape7 = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, 0, unitAwareborderSize, unitAwareborderSize) 'bottom left
+        croppedBottomLeftShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", 0, 0, unitAwareborderSize, unitAwareborderSize)
         CyrofenDraw.ActiveLayer.Paste()
-        croppedBorderShape8 = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", CyrofenDraw.ActivePage.SizeWidth - unitAwareborderSize, 0, CyrofenDraw.ActivePage.SizeWidth, unitAwareborderSize) 'bottom right
+        croppedBottomRightShape = CyrofenDraw.ActiveSelection.CustomCommand("Crop", "CropRectArea", CyrofenDraw.ActivePage.SizeWidth - unitAwareborderSize, 0, CyrofenDraw.ActivePage.SizeWidth, unitAwareborderSize)
         ' The page is resized only after all crops, because every crop rectangle reads the current
         ' page size. Resizing first would change SizeWidth and SizeHeight and shift the strips.
         resizePage(unitAwareborderSize) 'expand page by borderSize on each side
 
         'Move cropped shapes to proper locations
-        croppedBorderShape.Move(0, unitAwareborderSize)
-        croppedBorderShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipVertical)
-        croppedBorderShape2.Move(0, -unitAwareborderSize)
-        croppedBorderShape2.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipVertical)
-        croppedBorderShape3.Move(-unitAwareborderSize, 0)
-        croppedBorderShape3.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipHorizontal)
-        croppedBorderShape4.Move(unitAwareborderSize, 0)
-        croppedBorderShape4.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipHorizontal)
-        croppedBorderShape5.Move(-unitAwareborderSize, unitAwareborderSize)
-        croppedBorderShape5.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipBoth)
-        croppedBorderShape6.Move(unitAwareborderSize, unitAwareborderSize)
-        croppedBorderShape6.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipBoth)
-        croppedBorderShape7.Move(-unitAwareborderSize, -unitAwareborderSize)
-        croppedBorderShape7.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipBoth)
-        croppedBorderShape8.Move(unitAwareborderSize, -unitAwareborderSize)
-        croppedBorderShape8.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipBoth)
+        croppedTopShape.Move(0, unitAwareborderSize)
+        croppedTopShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipVertical)
+        croppedBottomShape.Move(0, -unitAwareborderSize)
+        croppedBottomShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipVertical)
+        croppedLeftShape.Move(-unitAwareborderSize, 0)
+        croppedLeftShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipHorizontal)
+        croppedRightShape.Move(unitAwareborderSize, 0)
+        croppedRightShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipHorizontal)
+        croppedTopLeftShape.Move(-unitAwareborderSize, unitAwareborderSize)
+        croppedTopLeftShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipBoth)
+        croppedTopRightShape.Move(unitAwareborderSize, unitAwareborderSize)
+        croppedTopRightShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipBoth)
+        croppedBottomLeftShape.Move(-unitAwareborderSize, -unitAwareborderSize)
+        croppedBottomLeftShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipBoth)
+        croppedBottomRightShape.Move(unitAwareborderSize, -unitAwareborderSize)
+        croppedBottomRightShape.Flip(Cyrofen.Interop.VGCore.cdrFlipAxes.cdrFlipBoth)
 
         Return True
     End Function
