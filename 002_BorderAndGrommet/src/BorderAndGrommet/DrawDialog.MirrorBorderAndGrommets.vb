@@ -162,15 +162,15 @@ Partial Public Class DrawDialog
         grommetHole.Fill.UniformColor.RegistrationAssign()
         grommetHole.Outline.SetNoOutline()
 
-        Dim gR_WR As Cyrofen.Interop.CyrofenDRAW.Shape = CyrofenDraw.ActiveLayer.CreateEllipse2(G_size * 0.35, G_size * 0.35, G_size * 0.35, G_size * 0.35, 90, 90, False)
+        Dim grommetInnerRing As Cyrofen.Interop.CyrofenDRAW.Shape = CyrofenDraw.ActiveLayer.CreateEllipse2(G_size * 0.35, G_size * 0.35, G_size * 0.35, G_size * 0.35, 90, 90, False)
         ' This is the same style string as the outer ring, and the two should stay identical.
-        gR_WR.Style.StringAssign("{""fill"":{""type"":""1"",""secondaryColor"":""CMYK,USER,0,0,0,0,100,00000000-0000-0000-0000-000000000000"",""primaryColor"":""REGCOLOR,USER,0,00000000-0000-0000-0000-000000000000"",""overprint"":""0"",""screenSpec"":""0,0,45000000,60,0""},""outline"":{""color"":""CMYK,USER,0,0,0,100,100,00000000-0000-0000-0000-000000000000"",""width"":""0""},""transparency"":{}}")
-        gR_WR.Outline.SetNoOutline()
+        grommetInnerRing.Style.StringAssign("{""fill"":{""type"":""1"",""secondaryColor"":""CMYK,USER,0,0,0,0,100,00000000-0000-0000-0000-000000000000"",""primaryColor"":""REGCOLOR,USER,0,00000000-0000-0000-0000-000000000000"",""overprint"":""0"",""screenSpec"":""0,0,45000000,60,0""},""outline"":{""color"":""CMYK,USER,0,0,0,100,100,00000000-0000-0000-0000-000000000000"",""width"":""0""},""transparency"":{}}")
+        grommetInnerRing.Outline.SetNoOutline()
 
         ' The circles are created at different centres, so they must be aligned to the ring's
         ' centre before grouping.
         grommetHole.AlignToShape(cdrAlignType.cdrAlignHCenter Or cdrAlignType.cdrAlignVCenter, grommetRing, cdrTextAlignOrigin.cdrTextAlignBoundingBox)
-        gR_WR.AlignToShape(cdrAlignType.cdrAlignHCenter Or cdrAlignType.cdrAlignVCenter, grommetRing, cdrTextAlignOrigin.cdrTextAlignBoundingBox)
+        grommetInnerRing.AlignToShape(cdrAlignType.cdrAlignHCenter Or cdrAlignType.cdrAlignVCenter, grommetRing, cdrTextAlignOrigin.cdrTextAlignBoundingBox)
 
         'Create X notch inside hole
         Dim X_rec As Cyrofen.Interop.CyrofenDRAW.Shape = CyrofenDraw.ActiveLayer.CreateRectangle(G_size * 0.8, 0, 0, G_size * 0.1, 0, 0, 0, 0)
@@ -188,7 +188,7 @@ Partial Public Class DrawDialog
         X.AddToSelection()
         grommetRing.AddToSelection()
         grommetHole.AddToSelection()
-        gR_WR.AddToSelection()
+        grommetInnerRing.AddToSelection()
         ' The returned group is a template; placeGrommets duplicates it and then deletes it.
         Dim grommet As Cyrofen.Interop.CyrofenDRAW.Shape = CyrofenDraw.ActiveSelection.Group()
         grommet.Name = Border_and_Grommet_title.Item(1)
