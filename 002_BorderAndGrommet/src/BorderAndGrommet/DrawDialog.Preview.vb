@@ -15,7 +15,6 @@ Partial Public Class DrawDialog
 
     Private Sub bw_DoWork(sender As Object, _
   e As DoWorkEventArgs)
-        Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
         ' If cancellation was requested before the work began, nothing is drawn or exported.
         If (bw.CancellationPending = True) Then
             e.Cancel = True

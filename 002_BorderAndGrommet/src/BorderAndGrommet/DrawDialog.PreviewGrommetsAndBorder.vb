@@ -127,23 +127,16 @@ Partial Public Class DrawDialog
                 ' one sized just above.
                 addGrommetMarkersCorners(targetName, sizeOfGrommet)
 
-
-                Dim targetName1(4) As System.Windows.Shapes.Ellipse
-
                 grommetsCornerTopRightHolder.Height = sizeOfGrommet
                 grommetsCornerTopRightHolder.Width = sizeOfGrommet
 
                 addGrommetMarkersCorners(targetName, sizeOfGrommet)
-
-                Dim targetName2(4) As System.Windows.Shapes.Ellipse
 
                 grommetsCornerBottomLeftHolder.Height = sizeOfGrommet
                 grommetsCornerBottomLeftHolder.Width = sizeOfGrommet
 
 
                 addGrommetMarkersCorners(targetName, sizeOfGrommet)
-
-                Dim targetName3(4) As System.Windows.Shapes.Ellipse
 
                 grommetsCornerBottomRightHolder.Height = sizeOfGrommet
                 grommetsCornerBottomRightHolder.Width = sizeOfGrommet
@@ -255,23 +248,16 @@ Partial Public Class DrawDialog
 
             addGrommetMarkersCorners(targetName, sizeOfGrommet)
 
-
-            Dim targetName1(4) As System.Windows.Shapes.Ellipse
-
             grommetsCornerTopRightHolder.Height = sizeOfGrommet
             grommetsCornerTopRightHolder.Width = sizeOfGrommet
 
             addGrommetMarkersCorners(targetName, sizeOfGrommet)
-
-            Dim targetName2(4) As System.Windows.Shapes.Ellipse
 
             grommetsCornerBottomLeftHolder.Height = sizeOfGrommet
             grommetsCornerBottomLeftHolder.Width = sizeOfGrommet
 
 
             addGrommetMarkersCorners(targetName, sizeOfGrommet)
-
-            Dim targetName3(4) As System.Windows.Shapes.Ellipse
 
             grommetsCornerBottomRightHolder.Height = sizeOfGrommet
             grommetsCornerBottomRightHolder.Width = sizeOfGrommet
@@ -448,9 +434,7 @@ Partial Public Class DrawDialog
     ''' a white background marks the side as on.
     ''' </summary>
     Private Sub grommetsInCorners_Click(sender As Object, e As RoutedEventArgs)
-        Dim rtnOfUpdate As Boolean
-
-        rtnOfUpdate = updateGrommets("grommetsInCorners")
+        updateGrommets("grommetsInCorners")
 
         If grommetsInCornersPressed = True Then
             grommetsInCorners.Background = originalBackgroundButtonColor
@@ -466,9 +450,7 @@ Partial Public Class DrawDialog
     End Sub
 
     Private Sub grommetsInTop_Click(sender As Object, e As RoutedEventArgs)
-        Dim rtnOfUpdate As Boolean
-
-        rtnOfUpdate = updateGrommets("grommetsInTop")
+        updateGrommets("grommetsInTop")
 
         If grommetsInTopPressed = True Then
 
@@ -484,9 +466,7 @@ Partial Public Class DrawDialog
     End Sub
 
     Private Sub grommetsInBottom_Click(sender As Object, e As RoutedEventArgs)
-        Dim rtnOfUpdate As Boolean
-
-        rtnOfUpdate = updateGrommets("grommetsInBottom")
+        updateGrommets("grommetsInBottom")
 
 
         If grommetsInBottomPressed = True Then
@@ -502,9 +482,7 @@ Partial Public Class DrawDialog
     End Sub
 
     Private Sub grommetsInLeft_Click(sender As Object, e As RoutedEventArgs)
-        Dim rtnOfUpdate As Boolean
-
-        rtnOfUpdate = updateGrommets("grommetsInLeft")
+        updateGrommets("grommetsInLeft")
 
 
         ' Vertical
@@ -522,9 +500,7 @@ Partial Public Class DrawDialog
     End Sub
 
     Private Sub grommetsInRight_Click(sender As Object, e As RoutedEventArgs)
-        Dim rtnOfUpdate As Boolean
-
-        rtnOfUpdate = updateGrommets("grommetsInRight")
+        updateGrommets("grommetsInRight")
 
 
         ' Right Side
