@@ -263,7 +263,7 @@ Partial Public Class DrawDialog
     Public Function setDocUnits() As Boolean
         If CyrofenDraw.ActiveDocument.Rulers.HUnits = cdrUnit.cdrInch Then
 
-            currentmeMesurmentUnit = Border_and_Grommet_units(0)
+            currentMeasurementUnit = Border_and_Grommet_units(0)
             borderSizeUnits.Content = Border_and_Grommet_units(0)
             grommetSizeUnits.Content = Border_and_Grommet_units(0)
             marginFromPageUnits.Content = Border_and_Grommet_units(0)
@@ -281,7 +281,7 @@ Partial Public Class DrawDialog
 
         ElseIf CyrofenDraw.ActiveDocument.Rulers.HUnits = cdrUnit.cdrMillimeter Then
 
-            currentmeMesurmentUnit = Border_and_Grommet_units(3)
+            currentMeasurementUnit = Border_and_Grommet_units(3)
             borderSizeUnits.Content = Border_and_Grommet_units(3)
             grommetSizeUnits.Content = Border_and_Grommet_units(3)
             marginFromPageUnits.Content = Border_and_Grommet_units(3)
@@ -301,7 +301,7 @@ Partial Public Class DrawDialog
 
         ElseIf CyrofenDraw.ActiveDocument.Rulers.HUnits = cdrUnit.cdrCentimeter Then
 
-            currentmeMesurmentUnit = Border_and_Grommet_units(1)
+            currentMeasurementUnit = Border_and_Grommet_units(1)
             borderSizeUnits.Content = Border_and_Grommet_units(1)
             grommetSizeUnits.Content = Border_and_Grommet_units(1)
             marginFromPageUnits.Content = Border_and_Grommet_units(1)
@@ -324,13 +324,13 @@ Partial Public Class DrawDialog
             OriginalDocumentRulerH = CyrofenDraw.ActiveDocument.Rulers.HUnits
             OriginalDocumentRulerV = CyrofenDraw.ActiveDocument.Rulers.VUnits
             ' Rulers that are not inch, millimetre or centimetre are switched to inches for a US
-            ' English UI and to millimetres otherwise. After this every branch in calculateRation
+            ' English UI and to millimetres otherwise. After this every branch in calculateRatio
             ' can match.
             CyrofenDraw.ActiveDocument.Unit = cdrUnit.cdrInch
             CyrofenDraw.ActiveDocument.Rulers.HUnits = cdrUnit.cdrInch
             CyrofenDraw.ActiveDocument.Rulers.VUnits = cdrUnit.cdrInch
 
-            currentmeMesurmentUnit = Border_and_Grommet_units(0)
+            currentMeasurementUnit = Border_and_Grommet_units(0)
             borderSizeUnits.Content = Border_and_Grommet_units(0)
             grommetSizeUnits.Content = Border_and_Grommet_units(0)
             marginFromPageUnits.Content = Border_and_Grommet_units(0)
@@ -356,7 +356,7 @@ Partial Public Class DrawDialog
             CyrofenDraw.ActiveDocument.Rulers.HUnits = cdrUnit.cdrMillimeter
             CyrofenDraw.ActiveDocument.Rulers.VUnits = cdrUnit.cdrMillimeter
 
-            currentmeMesurmentUnit = Border_and_Grommet_units(3)
+            currentMeasurementUnit = Border_and_Grommet_units(3)
             borderSizeUnits.Content = Border_and_Grommet_units(3)
             grommetSizeUnits.Content = Border_and_Grommet_units(3)
             marginFromPageUnits.Content = Border_and_Grommet_units(3)
@@ -393,7 +393,7 @@ Partial Public Class DrawDialog
     ''' Gives preview pixels per ruler unit; pageSize is expected in inches. Example: previewSize
     ''' 400, pageSize 8 in, millimetre ruler gives 400 / 203.2 ≈ 1.97.
     ''' </summary>
-    Public Function calculateRation(ByVal previewSize As Double, ByVal pageSize As Double) As Boolean
+    Public Function calculateRatio(ByVal previewSize As Double, ByVal pageSize As Double) As Boolean
         If CyrofenDraw.ActiveDocument.Rulers.HUnits = cdrUnit.cdrInch Then
             calculatedRatio = previewSize / (pageSize)
         ElseIf CyrofenDraw.ActiveDocument.Rulers.HUnits = cdrUnit.cdrMillimeter Then

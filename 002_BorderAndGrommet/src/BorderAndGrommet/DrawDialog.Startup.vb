@@ -27,14 +27,14 @@ Partial Public Class DrawDialog
     Public startPreviewHeight As Double = 0.0#
     Public borderColorHex As String = "#000000"
     Public calculatedRatio As Double = 30
-    Public currentmeMesurmentUnit As String = ""
+    Public currentMeasurementUnit As String = ""
 
 
     Public previewborderSize As Double = 2
     Public previewGrommetSize As Double = 0.25
     Public previewMarginValue As Double = 2
     ''' <summary>
-    ''' These are the preview extents passed to calculateRation for the longer side: 291 when tall,
+    ''' These are the preview extents passed to calculateRatio for the longer side: 291 when tall,
     ''' 400 when wide.
     ''' </summary>
     Public preViewPageSizePortrait As Double = 291
@@ -231,9 +231,9 @@ Partial Public Class DrawDialog
 
         ' Start initial preview
         If Me.actualPageSizeHeight >= Me.actualPageSizeWidth Then
-            Me.calculateRation(Me.preViewPageSizePortrait, Me.pageSizeHeightNative)
+            Me.calculateRatio(Me.preViewPageSizePortrait, Me.pageSizeHeightNative)
         Else
-            Me.calculateRation(Me.preViewPageSizeLandscape, Me.pageSizeWidthNative)
+            Me.calculateRatio(Me.preViewPageSizeLandscape, Me.pageSizeWidthNative)
 
         End If
 
@@ -262,7 +262,7 @@ Partial Public Class DrawDialog
         Me.previewDisplayPageHeight = Math.Round(Me.actualPageSizeHeight, 3, MidpointRounding.AwayFromZero)
         Me.previewDisplayPageWidth = Math.Round(Me.actualPageSizeWidth, 3, MidpointRounding.AwayFromZero)
         ' Label 7 goes with the height and label 6 with the width, so the height is shown first.
-        Me.previewDisplay.Content = Me.Border_and_Grommet_label(7) & " " & Me.previewDisplayPageHeight & " " & Me.currentmeMesurmentUnit & ", " & Me.Border_and_Grommet_label(6) & " " & Me.previewDisplayPageWidth & " " & Me.currentmeMesurmentUnit
+        Me.previewDisplay.Content = Me.Border_and_Grommet_label(7) & " " & Me.previewDisplayPageHeight & " " & Me.currentMeasurementUnit & ", " & Me.Border_and_Grommet_label(6) & " " & Me.previewDisplayPageWidth & " " & Me.currentMeasurementUnit
 
         Return True
     End Function
@@ -420,9 +420,9 @@ Partial Public Class DrawDialog
         Me.actualPageSizeHeight = Me.CyrofenDraw.ConvertUnits(Me.CyrofenDraw.ActivePage.SizeHeight, Cyrofen.Interop.VGCore.cdrUnit.cdrInch, Me.CyrofenDraw.ActiveDocument.Rulers.VUnits)
         Me.startPreviewHeight = 0.0#
         If Me.actualPageSizeHeight >= Me.actualPageSizeWidth Then
-            Me.calculateRation(Me.preViewPageSizePortrait, Me.CyrofenDraw.ActivePage.SizeHeight)
+            Me.calculateRatio(Me.preViewPageSizePortrait, Me.CyrofenDraw.ActivePage.SizeHeight)
         Else
-            Me.calculateRation(Me.preViewPageSizeLandscape, Me.CyrofenDraw.ActivePage.SizeWidth)
+            Me.calculateRatio(Me.preViewPageSizeLandscape, Me.CyrofenDraw.ActivePage.SizeWidth)
 
         End If
 
@@ -445,9 +445,9 @@ Partial Public Class DrawDialog
         Me.actualPageSizeHeight = Me.CyrofenDraw.ConvertUnits(Me.currentActiveSelection.SizeHeight, Cyrofen.Interop.VGCore.cdrUnit.cdrInch, Me.CyrofenDraw.ActiveDocument.Rulers.VUnits)
         Me.startPreviewHeight = 0.0#
         If Me.actualPageSizeHeight >= Me.actualPageSizeWidth Then
-            Me.calculateRation(Me.preViewPageSizePortrait, Me.currentActiveSelection.SizeHeight)
+            Me.calculateRatio(Me.preViewPageSizePortrait, Me.currentActiveSelection.SizeHeight)
         Else
-            Me.calculateRation(Me.preViewPageSizeLandscape, Me.currentActiveSelection.SizeWidth)
+            Me.calculateRatio(Me.preViewPageSizeLandscape, Me.currentActiveSelection.SizeWidth)
 
         End If
 
