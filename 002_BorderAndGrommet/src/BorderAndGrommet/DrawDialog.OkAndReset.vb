@@ -19,13 +19,13 @@ Partial Public Class DrawDialog
     Public Function okFromOutside() As Boolean
         GridDialog.Cursor = Input.Cursors.Wait
         'Initialization of variables
-        Dim backgroundRectangle As Cyrofen.Interop.CyrofenDRAW.Shape
-        Dim borderRectangle As Cyrofen.Interop.CyrofenDRAW.Shape
+        Dim borderGroup As Cyrofen.Interop.CyrofenDRAW.Shape
+        Dim grommetsGroup As Cyrofen.Interop.CyrofenDRAW.Shape
 
         Dim pageIsProcessedFlag As Boolean = False
 
         'Getting grommet size
-        Dim grommetSizeInt As Double
+        Dim grommetSizeInches As Double
 
         ' Scans from the topmost layer and stops at the first non-guide layer with the marker
         ' name. Only that layer's flag decides whether the page counts as processed.
@@ -153,43 +153,43 @@ Partial Public Class DrawDialog
 
         saveFileInfo()
         'Getting border size
-        Dim borderSizeInt As Double = CyrofenDraw.ConvertUnits(CDbl(borderSize.Text), CyrofenDraw.ActiveDocument.Rulers.HUnits, cdrUnit.cdrInch)
+        Dim borderSizeInches As Double = CyrofenDraw.ConvertUnits(CDbl(borderSize.Text), CyrofenDraw.ActiveDocument.Rulers.HUnits, cdrUnit.cdrInch)
         'Getting margin from page
-        Dim marginFromPageInt As Double = CyrofenDraw.ConvertUnits(CDbl(marginFromPage.Text), CyrofenDraw.ActiveDocument.Rulers.HUnits, cdrUnit.cdrInch)
-        grommetSizeInt = CyrofenDraw.ConvertUnits(CDbl(grommetSize.Text), CyrofenDraw.ActiveDocument.Rulers.HUnits, cdrUnit.cdrInch)
+        Dim marginFromPageInches As Double = CyrofenDraw.ConvertUnits(CDbl(marginFromPage.Text), CyrofenDraw.ActiveDocument.Rulers.HUnits, cdrUnit.cdrInch)
+        grommetSizeInches = CyrofenDraw.ConvertUnits(CDbl(grommetSize.Text), CyrofenDraw.ActiveDocument.Rulers.HUnits, cdrUnit.cdrInch)
 
         If grommetsInBorder.IsChecked And grommetsInBorder.IsEnabled Then
             If (borderTypeComboBox.SelectedIndex = 0) Then
-                createNoneborder(borderSizeInt)
+                createNoneborder(borderSizeInches)
             ElseIf (borderTypeComboBox.SelectedIndex = 1) Then
-                createColorborder(borderSizeInt)
+                createColorborder(borderSizeInches)
             ElseIf (borderTypeComboBox.SelectedIndex = 2) Then
-                createborderStretch(borderSizeInt)
+                createborderStretch(borderSizeInches)
             ElseIf (borderTypeComboBox.SelectedIndex = 3) Then
-                createborderMirror(borderSizeInt)
+                createborderMirror(borderSizeInches)
             End If
-            ' Everything on the active layer becomes one group named as the background.
+            ' Everything on the active layer becomes one group named as the border.
             CyrofenDraw.ActiveLayer.Shapes.All.CreateSelection()
-            backgroundRectangle = CyrofenDraw.ActiveSelection.Group
-            backgroundRectangle.Name = Border_and_Grommet_title(0)
+            borderGroup = CyrofenDraw.ActiveSelection.Group
+            borderGroup.Name = Border_and_Grommet_title(0)
             ' Offset is the margin plus half the grommet size: a 0.5 in margin and a 0.4 in
             ' grommet give 0.7 in.
-            placeGrommets(marginFromPageInt + (grommetSizeInt / 2), createGrommet(grommetSizeInt))
-            ' Selects everything on the active layer, so the background group made above is
+            placeGrommets(marginFromPageInches + (grommetSizeInches / 2), createGrommet(grommetSizeInches))
+            ' Selects everything on the active layer, so the border group made above is
             ' grouped together with the grommets.
             CyrofenDraw.ActiveLayer.Shapes.All.CreateSelection()
-            borderRectangle = CyrofenDraw.ActiveSelection.Group
-            borderRectangle.Name = Border_and_Grommet_title(1)
+            grommetsGroup = CyrofenDraw.ActiveSelection.Group
+            grommetsGroup.Name = Border_and_Grommet_title(1)
             ' Relies on a layer named Border_and_Grommet_title(1) existing on the page at this
             ' point. Its shapes are merged into the marker layer and the emptied layer is removed.
             CyrofenDraw.ActivePage.Layers(Border_and_Grommet_title(1)).Shapes.All().MoveToLayer(CyrofenDraw.ActivePage.Layers(Border_and_Grommet_title(3)))
             CyrofenDraw.ActivePage.Layers(Border_and_Grommet_title(1)).Delete()
         Else
             If EnableGrommets.IsChecked Then
-                placeGrommets(marginFromPageInt + (grommetSizeInt / 2), createGrommet(grommetSizeInt))
+                placeGrommets(marginFromPageInches + (grommetSizeInches / 2), createGrommet(grommetSizeInches))
                 CyrofenDraw.ActiveLayer.Shapes.All.CreateSelection()
-                borderRectangle = CyrofenDraw.ActiveSelection.Group
-                borderRectangle.Name = Border_and_Grommet_title(1)
+                grommetsGroup = CyrofenDraw.ActiveSelection.Group
+                grommetsGroup.Name = Border_and_Grommet_title(1)
                 ' With a border also enabled, the grommet layer stays separate until the border is
                 ' drawn, and the merge happens in the border branch below.
                 If Not EnableBorder.IsChecked Then
@@ -205,17 +205,17 @@ Partial Public Class DrawDialog
                     CyrofenDraw.ActivePage.Layers(Border_and_Grommet_title(1)).Visible = False
                 End If
                 If (borderTypeComboBox.SelectedIndex = 0) Then
-                    createNoneborder(borderSizeInt)
+                    createNoneborder(borderSizeInches)
                 ElseIf (borderTypeComboBox.SelectedIndex = 1) Then
-                    createColorborder(borderSizeInt)
+                    createColorborder(borderSizeInches)
                 ElseIf (borderTypeComboBox.SelectedIndex = 2) Then
-                    createborderStretch(borderSizeInt)
+                    createborderStretch(borderSizeInches)
                 ElseIf (borderTypeComboBox.SelectedIndex = 3) Then
-                    createborderMirror(borderSizeInt)
+                    createborderMirror(borderSizeInches)
                 End If
                 CyrofenDraw.ActiveLayer.Shapes.All.CreateSelection()
-                backgroundRectangle = CyrofenDraw.ActiveSelection.Group
-                backgroundRectangle.Name = Border_and_Grommet_title(0)
+                borderGroup = CyrofenDraw.ActiveSelection.Group
+                borderGroup.Name = Border_and_Grommet_title(0)
 
                 If EnableGrommets.IsChecked Then
                     CyrofenDraw.ActivePage.Layers(Border_and_Grommet_title(1)).Visible = True
