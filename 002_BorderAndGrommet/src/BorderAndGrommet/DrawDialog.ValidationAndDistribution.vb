@@ -202,13 +202,11 @@ Partial Public Class DrawDialog
         'gromment spacing is defined as distance from center to center
 
         Dim numOfGrommetsTotal As Integer = 0
-        Dim unroundedNumOfGrommets As Integer = 0
+        Dim numOfSpacings As Integer = 0
         Dim outerMargin As Double = 0
         Dim borderSizeNative As Double = 0
         Dim pageSideRealSize As Double = 0
-        Dim distanceNativeInInches As Double = 0
 
-        distanceNativeInInches = distanceNative
         If validateDecimalNumber(marginFromPage, False) Then
             ' Margin is typed in the document's horizontal ruler units and converted to inches,
             ' then doubled for both ends of the side. Text that fails validation counts as no
@@ -225,21 +223,20 @@ Partial Public Class DrawDialog
         ' For example, a 24 in side with a 0.5 in margin and no border gives 24 + 0 - 1 = 23 in.
         pageSideRealSize = pageSideSize + borderSizeNative - outerMargin
         ' A usable length shorter than one spacing fits no pair of grommets, so the result is 0.
-        If pageSideRealSize < distanceNativeInInches Then
+        If pageSideRealSize < distanceNative Then
             Return numOfGrommetsTotal
         End If
         ' CInt rounds to the nearest whole number, with halves going to the even one. With 23 in
         ' and 6 in spacing, 3.83 becomes 4 intervals, so the real gap is 23 / 4 = 5.75 in. 2.5
         ' becomes 2.
-        unroundedNumOfGrommets = CInt(pageSideRealSize / distanceNativeInInches)
+        numOfSpacings = CInt(pageSideRealSize / distanceNative)
 
         ' A quotient below 1.5 rounds to 1: one spacing fits, so two grommets, one at each end.
-        If unroundedNumOfGrommets < 1 Then
+        If numOfSpacings < 1 Then
             Return numOfGrommetsTotal
         End If
-        ' The +1 adds the grommet at the starting end, so 4 intervals give 5 grommets. Math.Round
-        ' leaves the value as it is, because it is already whole.
-        numOfGrommetsTotal = Decimal.Add(Math.Round(CDec(unroundedNumOfGrommets)), 1)
+        ' The +1 adds the grommet at the starting end, so 4 intervals give 5 grommets.
+        numOfGrommetsTotal = numOfSpacings + 1
 
         Return numOfGrommetsTotal
     End Function
