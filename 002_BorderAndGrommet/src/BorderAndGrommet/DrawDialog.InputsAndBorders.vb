@@ -23,16 +23,16 @@ Partial Public Class DrawDialog
                 ' on.
                 textData.Select(textData.Text.Length, 0)
                 ' At least two grommets are required, and the count must stay below the longer
-                ' page side, converted to Integer. The starting value of 10 is always overwritten.
+                ' page side, converted to Integer.
                 If textData.Text > 1 Then
-                    Dim maxGrommetHeight As Integer = 10
+                    Dim maxNumOfGrommets As Integer
                     If CyrofenDraw.ActivePage.SizeHeight > CyrofenDraw.ActivePage.SizeWidth Then
-                        maxGrommetHeight = CyrofenDraw.ActivePage.SizeHeight
+                        maxNumOfGrommets = CyrofenDraw.ActivePage.SizeHeight
                     Else
-                        maxGrommetHeight = CyrofenDraw.ActivePage.SizeWidth
+                        maxNumOfGrommets = CyrofenDraw.ActivePage.SizeWidth
                     End If
 
-                    If textData.Text < maxGrommetHeight Then
+                    If textData.Text < maxNumOfGrommets Then
                         textData.BorderBrush = Brushes.DarkGray
                         textData.Foreground = Brushes.Black
                         Return True

@@ -119,11 +119,7 @@ Partial Public Class DrawDialog
     '-----------------------------------------------------------------------
     Public Function resizePage(ByVal borderSize As Double) As Boolean 'resizes page by the size of the border
         ' The size is set on the master page, so it applies to the whole document.
-        Dim m_Page As Page = CyrofenDraw.ActiveDocument.MasterPage
-
-        m_Page.SetSize(CyrofenDraw.ConvertUnits(actualPageSizeWidth, CyrofenDraw.ActiveDocument.Rulers.HUnits, cdrUnit.cdrInch) + (borderSize * 2), CyrofenDraw.ConvertUnits(actualPageSizeHeight, CyrofenDraw.ActiveDocument.Rulers.VUnits, cdrUnit.cdrInch) + (borderSize * 2))
-
-        m_Page = Nothing
+        CyrofenDraw.ActiveDocument.MasterPage.SetSize(CyrofenDraw.ConvertUnits(actualPageSizeWidth, CyrofenDraw.ActiveDocument.Rulers.HUnits, cdrUnit.cdrInch) + (borderSize * 2), CyrofenDraw.ConvertUnits(actualPageSizeHeight, CyrofenDraw.ActiveDocument.Rulers.VUnits, cdrUnit.cdrInch) + (borderSize * 2))
         Return True
     End Function
 

@@ -6,8 +6,6 @@ Namespace BorderAndGrommet
 Partial Public Class DrawDialog
     Inherits System.Windows.Controls.UserControl
 
-    'variables for scripts
-
 
 
     ''' <summary>
@@ -83,8 +81,7 @@ Partial Public Class DrawDialog
                 Dim currentActvePageGroup As Cyrofen.Interop.CyrofenDRAW.Shape
                 currentActvePageGroup = CyrofenDraw.ActivePage.Shapes.All.Group
                 currentActvePageGroup.CreateSelection()
-                Dim alignThinShape = CyrofenDraw.ActiveSelection
-                alignThinShape.AlignAndDistribute(cdrAlignDistributeH.cdrAlignDistributeHAlignCenter, cdrAlignDistributeV.cdrAlignDistributeVAlignCenter, cdrAlignShapesTo.cdrAlignShapesToCenterOfPage, cdrDistributeArea.cdrDistributeToSelection)
+                CyrofenDraw.ActiveSelection.AlignAndDistribute(cdrAlignDistributeH.cdrAlignDistributeHAlignCenter, cdrAlignDistributeV.cdrAlignDistributeVAlignCenter, cdrAlignShapesTo.cdrAlignShapesToCenterOfPage, cdrDistributeArea.cdrDistributeToSelection)
                 CyrofenDraw.ActivePage.SizeHeight = CyrofenDraw.ActiveSelection.SizeHeight
                 CyrofenDraw.ActivePage.SizeWidth = CyrofenDraw.ActiveSelection.SizeWidth
                 CyrofenDraw.ActiveSelection.Ungroup()

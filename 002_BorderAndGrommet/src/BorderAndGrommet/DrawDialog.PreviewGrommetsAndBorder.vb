@@ -690,14 +690,12 @@ Partial Public Class DrawDialog
         myStream.Seek(0, SeekOrigin.Begin)
         myStream.Position = 0
 
-        With myStream
-            previewBitmap.BeginInit()
-            previewBitmap.StreamSource = myStream
-            ' OnLoad decodes the whole image at EndInit, so the bitmap no longer depends on the
-            ' stream after this.
-            previewBitmap.CacheOption = BitmapCacheOption.OnLoad
-            previewBitmap.EndInit()
-        End With
+        previewBitmap.BeginInit()
+        previewBitmap.StreamSource = myStream
+        ' OnLoad decodes the whole image at EndInit, so the bitmap no longer depends on the
+        ' stream after this.
+        previewBitmap.CacheOption = BitmapCacheOption.OnLoad
+        previewBitmap.EndInit()
 
         targetGridHolder.Source = previewBitmap
         ' Uniform stretch inside the preview-image size makes each tile a full copy of the
