@@ -716,8 +716,6 @@ Partial Public Class DrawDialog
         ' Every tile gets its own bitmap, and the transforms below replace any set before. Index 2
         ' flips each tile and scales it by 15 along the same axes; index 3 only flips it. Sides
         ' flip on one axis and corners on both.
-        Dim tempTransform As ScaleTransform
-
         loadBorderImage(borderLeftImageHolder)
         loadBorderImage(borderRightImageHolder)
         loadBorderImage(borderTopImageHolder)
@@ -731,56 +729,26 @@ Partial Public Class DrawDialog
 
         If borderTypeComboBox.SelectedIndex = 2 Then
 
-            tempTransform = New ScaleTransform(-15, 1)
-            borderLeftImageHolder.RenderTransform = tempTransform
-
-            tempTransform = New ScaleTransform(-15, 1)
-            borderRightImageHolder.RenderTransform = tempTransform
-
-            tempTransform = New ScaleTransform(1, -15)
-            borderTopImageHolder.RenderTransform = tempTransform
-
-            tempTransform = New ScaleTransform(1, -15)
-            borderBottomImageHolder.RenderTransform = tempTransform
-
-            tempTransform = New ScaleTransform(-15, -15)
-            borderTopLeftImageHolder.RenderTransform = tempTransform
-
-            tempTransform = New ScaleTransform(-15, -15)
-            borderTopRightImageHolder.RenderTransform = tempTransform
-
-            tempTransform = New ScaleTransform(-15, -15)
-            borderBottomLeftImageHolder.RenderTransform = tempTransform
-
-            tempTransform = New ScaleTransform(-15, -15)
-            borderBottomRightImageHolder.RenderTransform = tempTransform
+            borderLeftImageHolder.RenderTransform = New ScaleTransform(-15, 1)
+            borderRightImageHolder.RenderTransform = New ScaleTransform(-15, 1)
+            borderTopImageHolder.RenderTransform = New ScaleTransform(1, -15)
+            borderBottomImageHolder.RenderTransform = New ScaleTransform(1, -15)
+            borderTopLeftImageHolder.RenderTransform = New ScaleTransform(-15, -15)
+            borderTopRightImageHolder.RenderTransform = New ScaleTransform(-15, -15)
+            borderBottomLeftImageHolder.RenderTransform = New ScaleTransform(-15, -15)
+            borderBottomRightImageHolder.RenderTransform = New ScaleTransform(-15, -15)
         End If
 
         If borderTypeComboBox.SelectedIndex = 3 Then
 
-            tempTransform = New ScaleTransform(-1, 1)
-            borderLeftImageHolder.RenderTransform = tempTransform
-
-            tempTransform = New ScaleTransform(-1, 1)
-            borderRightImageHolder.RenderTransform = tempTransform
-
-            tempTransform = New ScaleTransform(1, -1)
-            borderTopImageHolder.RenderTransform = tempTransform
-
-            tempTransform = New ScaleTransform(1, -1)
-            borderBottomImageHolder.RenderTransform = tempTransform
-
-            tempTransform = New ScaleTransform(-1, -1)
-            borderTopLeftImageHolder.RenderTransform = tempTransform
-
-            tempTransform = New ScaleTransform(-1, -1)
-            borderTopRightImageHolder.RenderTransform = tempTransform
-
-            tempTransform = New ScaleTransform(-1, -1)
-            borderBottomLeftImageHolder.RenderTransform = tempTransform
-
-            tempTransform = New ScaleTransform(-1, -1)
-            borderBottomRightImageHolder.RenderTransform = tempTransform
+            borderLeftImageHolder.RenderTransform = New ScaleTransform(-1, 1)
+            borderRightImageHolder.RenderTransform = New ScaleTransform(-1, 1)
+            borderTopImageHolder.RenderTransform = New ScaleTransform(1, -1)
+            borderBottomImageHolder.RenderTransform = New ScaleTransform(1, -1)
+            borderTopLeftImageHolder.RenderTransform = New ScaleTransform(-1, -1)
+            borderTopRightImageHolder.RenderTransform = New ScaleTransform(-1, -1)
+            borderBottomLeftImageHolder.RenderTransform = New ScaleTransform(-1, -1)
+            borderBottomRightImageHolder.RenderTransform = New ScaleTransform(-1, -1)
 
         End If
 
